@@ -126,12 +126,12 @@ Public Class DialogBase
 #Region " Painting Methods "
 
   ''' <summary>
-  ''' The optional parameters are untyped. StartColor must be a Color and r a Rectangle, or the
+  ''' The optional parameters are Objects. StartColor must be a Color and r a Rectangle, or the
   ''' CType calls below throw. Vertical blend: StartColor at the top, Control at 80%, ControlDark
   ''' at the bottom.
   ''' </summary>
   Protected Sub PaintBackground(ByRef g As Drawing.Graphics, _
-  Optional ByVal StartColor = Nothing, Optional ByVal r = Nothing)
+  Optional ByVal StartColor As Object = Nothing, Optional ByVal r As Object = Nothing)
 
     If StartColor Is Nothing Then
       StartColor = SystemColors.ControlLight

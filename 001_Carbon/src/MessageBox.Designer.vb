@@ -28,7 +28,7 @@ Partial Public Class MessageBox
         Me.cmdNo = New System.Windows.Forms.Button
         Me.cmdCancel = New System.Windows.Forms.Button
         Me.cmdOK = New System.Windows.Forms.Button
-        Me.lblMessage = New System.Windows.Forms.Label
+        Me.lblMessage = New Carbon.Label
         Me.txtMore = New System.Windows.Forms.TextBox
         Me.cmdMore = New System.Windows.Forms.Button
         Me.Link = New System.Windows.Forms.LinkLabel

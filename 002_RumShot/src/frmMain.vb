@@ -639,6 +639,24 @@ Public Class frmMain
     End Sub
 
     ''' <summary>
+    ''' Rebuilds _PrePreview from the part of the shot that lies under the theme's shot area on
+    ''' screen, then applies the theme's mask to it.
+    ''' </summary>
+    Private Sub GeneratePreview()
+        If Not _PrePreview Is Nothing Then
+            _PrePreview.Dispose()
+        End If
+        _PrePreview = New Bitmap(Settings.Theme.ShotWidth, Settings.Theme.ShotHeight, PixelFormat.Format32bppArgb)
+
+        Dim ShotPos As Point = _PanelPreview.PointToScreen(New Point(Settings.Theme.ShotX, Settings.Theme.ShotY))
+        Dim pg As Graphics = Graphics.FromImage(_PrePreview)
+        pg.DrawImage(_Screen.ShotImage, New Rectangle(0, 0, _PrePreview.Width, _PrePreview.Height), ShotPos.X - _Screen.Rect.X, ShotPos.Y - _Screen.Rect.Y, _PrePreview.Width, _PrePreview.Height, GraphicsUnit.Pixel)
+        pg.Dispose()
+
+        MaskPreview2(_PrePreview)
+    End Sub
+
+    ''' <summary>
     ''' Writes the mask's alpha into Preview in place. The preview must be 32bppArgb and the mask
     ''' must have its dimensions. The form is disabled while it runs.
     ''' </summary>

@@ -276,6 +276,38 @@ Public Class frmPop
     End Sub
 
     ''' <summary>
+    ''' Cuts the masked part of the shot under the window's shot area into _PreviewSlice and
+    ''' draws the theme with it onto g, the slice before the images of layer ShotLayerPos.
+    ''' </summary>
+    Private Sub GeneratePreview(ByVal g As Graphics)
+        Dim Shot As New Bitmap(Settings.Theme.ShotWidth, Settings.Theme.ShotHeight, Drawing.Imaging.PixelFormat.Format32bppArgb)
+        Dim sg As Graphics = Graphics.FromImage(Shot)
+        sg.DrawImage(_Screen.ShotImage, New Rectangle(0, 0, Shot.Width, Shot.Height), Me.Left + Settings.Theme.ShotX - _Screen.Rect.X, Me.Top + Settings.Theme.ShotY - _Screen.Rect.Y, Shot.Width, Shot.Height, GraphicsUnit.Pixel)
+        sg.Dispose()
+        MaskPreview2(Shot)
+
+        If Not _PreviewSlice Is Nothing Then
+            _PreviewSlice.Dispose()
+        End If
+        _PreviewSlice = New Bitmap(Settings.Theme.PreviewWidth, Settings.Theme.PreviewHeight, Drawing.Imaging.PixelFormat.Format32bppArgb)
+        sg = Graphics.FromImage(_PreviewSlice)
+        sg.DrawImage(Shot, Settings.Theme.ShotX, Settings.Theme.ShotY, Shot.Width, Shot.Height)
+        sg.Dispose()
+        Shot.Dispose()
+
+        For Layer As Integer = 0 To Settings.Theme.Layers.Count - 1
+            If Settings.Theme.ShotLayerPos = Layer Then
+                g.DrawImage(_PreviewSlice, 0, 0, _PreviewSlice.Width, _PreviewSlice.Height)
+            End If
+            For Each LayerImg As ThemeToolbox.RumshotTheme.RumshotThemeLayerImage In Settings.Theme.Layers.Item(Layer).Images
+                If LayerImg.LayerImage IsNot Nothing Then
+                    g.DrawImage(LayerImg.LayerImage, LayerImg.X, LayerImg.Y, LayerImg.Width, LayerImg.Height)
+                End If
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Same alpha masking as MaskPreview2, but done on managed copies of both buffers, with
     ''' progress reported per pixel.
     ''' </summary>
