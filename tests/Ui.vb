@@ -82,6 +82,31 @@ Module Ui
     End Sub
 
     ''' <summary>
+    ''' Makes the desktop behind every window Left on the left half of the screen and Right on
+    ''' the right, as a wallpaper that the X server itself repaints (ImageMagick's display).
+    ''' </summary>
+    Public Sub Wallpaper(ByVal Left As Color, ByVal Right As Color)
+        Dim Screen As Rectangle = SystemInformation.VirtualScreen
+        Dim Picture As String = Path.Combine(Path.GetTempPath(), "wallpaper.png")
+        Using Halves As New Bitmap(Screen.Width, Screen.Height), g As Graphics = Graphics.FromImage(Halves)
+            g.Clear(Left)
+            g.FillRectangle(New SolidBrush(Right), Screen.Width \ 2, 0, Screen.Width, Screen.Height)
+            Halves.Save(Picture, Imaging.ImageFormat.Png)
+        End Using
+        Process.Start("display", "-window root " & Picture).WaitForExit()
+    End Sub
+
+    ''' <summary>
+    ''' The pixel at X, Y of the preview panel as it is painted.
+    ''' </summary>
+    Public Function PreviewPixel(ByVal Main As RumShot.frmMain, ByVal X As Integer, ByVal Y As Integer) As Color
+        Using Shown As New Bitmap(Main._PanelPreview.Width, Main._PanelPreview.Height)
+            Main._PanelPreview.DrawToBitmap(Shown, New Rectangle(Point.Empty, Shown.Size))
+            Return Shown.GetPixel(X, Y)
+        End Using
+    End Function
+
+    ''' <summary>
     ''' Writes a theme package: rstheme.xml with a Width by Height preview and shot area, one
     ''' layer image, and the mask when one is given.
     ''' </summary>

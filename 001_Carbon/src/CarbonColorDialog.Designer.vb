@@ -474,6 +474,7 @@ Partial Public Class CarbonColorDialog
         '
         'cmdOk
         '
+        Me.cmdOk.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.cmdOk.FlatStyle = System.Windows.Forms.FlatStyle.System
         Me.cmdOk.Location = New System.Drawing.Point(112, 124)
         Me.cmdOk.Name = "cmdOk"

@@ -109,9 +109,10 @@ Public Class frmMain
     End Sub
 
     Private Sub cmdSelect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _ButtonTake.Click
-        ' The form is hidden and given 100 ms to leave the screen so it does not appear in the
-        ' capture.
+        ' The form is hidden, the hide is sent to the display at once, and the form is given
+        ' 100 ms to leave the screen so it does not appear in the capture.
         Visible = False
+        Application.DoEvents()
         Threading.Thread.Sleep(100)
         _Screen.TakeShot()
         Visible = True
