@@ -66,20 +66,38 @@ Module Ui
     End Function
 
     ''' <summary>
-    ''' The visible control of Parent, at any depth, whose text is Caption.
+    ''' Every control of Parent, at any depth.
     ''' </summary>
-    Public Function Find(ByVal Parent As Control, ByVal Caption As String) As Control
+    Public Iterator Function All(ByVal Parent As Control) As IEnumerable(Of Control)
         For Each Child As Control In Parent.Controls
-            If Child.Visible AndAlso Child.Text = Caption Then Return Child
-            Dim Found As Control = Find(Child, Caption)
-            If Found IsNot Nothing Then Return Found
+            Yield Child
+            For Each Grandchild As Control In All(Child)
+                Yield Grandchild
+            Next
         Next
-        Return Nothing
+    End Function
+
+    Public Function Find(ByVal Parent As Control, ByVal Caption As String) As Control
+        Return All(Parent).FirstOrDefault(Function(Child) Child.Visible AndAlso Child.Text = Caption)
     End Function
 
     Public Sub Click(ByVal Dialog As Form, ByVal Caption As String)
         CType(Find(Dialog, Caption), Button).PerformClick()
     End Sub
+
+    ''' <summary>
+    ''' Answers a save dialog by typing FileName and saving, and a message box with OK.
+    ''' </summary>
+    Public Function SavingAs(ByVal FileName As String) As Action(Of Form)
+        Return Sub(Dialog)
+                   If TypeOf Dialog Is Carbon.MessageBox Then
+                       Click(Dialog, "&OK")
+                   Else
+                       All(Dialog).OfType(Of ComboBox).First(Function(Box) Box.GetType() Is GetType(ComboBox) AndAlso Box.DropDownStyle = ComboBoxStyle.DropDown).Text = FileName
+                       Click(Dialog, "Save")
+                   End If
+               End Sub
+    End Function
 
     ''' <summary>
     ''' Makes the desktop behind every window Left on the left half of the screen and Right on

@@ -1637,7 +1637,7 @@ Public Class frmMain
 
             Dim FtpInfo As New IO.FileInfo(PreviewFile)
 
-            Dim FtpRequest As System.Net.FtpWebRequest = GetFtpRequest(Settings.App.FtpAddress & Settings.App.FtpTarget & "/" & FtpInfo.Name)
+            Dim FtpRequest As System.Net.FtpWebRequest = GetFtpRequest(Settings.App.FtpAddress & ":" & Settings.App.FtpPort & Settings.App.FtpTarget & "/" & FtpInfo.Name)
             FtpRequest.Method = System.Net.WebRequestMethods.Ftp.UploadFile
             FtpRequest.UseBinary = True
             FtpRequest.Proxy = System.Net.WebRequest.GetSystemWebProxy
@@ -1651,7 +1651,7 @@ Public Class frmMain
             FtpRequest = Nothing
 
             FtpInfo = New FileInfo(ScreenFile)
-            FtpRequest = GetFtpRequest(Settings.App.FtpAddress & Settings.App.FtpTarget & "/" & FtpInfo.Name)
+            FtpRequest = GetFtpRequest(Settings.App.FtpAddress & ":" & Settings.App.FtpPort & Settings.App.FtpTarget & "/" & FtpInfo.Name)
             FtpRequest.Method = System.Net.WebRequestMethods.Ftp.UploadFile
             FtpRequest.UseBinary = True
             FtpRequest.Proxy = System.Net.WebRequest.GetSystemWebProxy
