@@ -101,4 +101,32 @@ Public Class SaveTests
         Assert.Empty(Directory.GetFiles(Path.Combine(ServerFolder, "up")))
     End Sub
 
+    <Fact>
+    Public Sub SaveWritesTheShotAndPreviewInEachFormatAndRemembersFolderAndFormat()
+        Dim Main As RumShot.frmMain = StartWithShot()
+        Dim Folder As String = TempFolder()
+        Dim Formats As New Dictionary(Of String, Imaging.ImageFormat) From {
+            {"png", Imaging.ImageFormat.Png}, {"jpg", Imaging.ImageFormat.Jpeg}, {"gif", Imaging.ImageFormat.Gif}, {"bmp", Imaging.ImageFormat.Bmp}}
+        For Each Format As KeyValuePair(Of String, Imaging.ImageFormat) In Formats
+            Dim Messages As List(Of String) = Answering(Sub() Main._ButtonSave.PerformClick(), SavingAs(Path.Combine(Folder, "shot." & Format.Key)))
+            Assert.Contains("have been saved", Messages.Last())
+            Using Shot As Image = Image.FromFile(Path.Combine(Folder, "shot." & Format.Key)), Preview As Image = Image.FromFile(Path.Combine(Folder, "shot_preview." & Format.Key))
+                Assert.Equal(Format.Value, Shot.RawFormat)
+                Assert.Equal(Format.Value, Preview.RawFormat)
+                Assert.Equal(RumShot._Screen.Rect.Size, Shot.Size)
+                Assert.Equal(New Size(472, 48), Preview.Size)
+            End Using
+        Next
+
+        Main._TextJPGQuality.Text = "3"
+        Answering(Sub() Main._ButtonSave.PerformClick(), SavingAs(Path.Combine(Folder, "low.jpg")))
+        Assert.True(New FileInfo(Path.Combine(Folder, "low.jpg")).Length < New FileInfo(Path.Combine(Folder, "shot.jpg")).Length)
+        Main.Close()
+
+        Dim Remembered As New Carbon.XmlManager(ConfigFile, Carbon.XmlManager.XML_TYPE.FILE)
+        Assert.Equal(Folder, Remembered.Item("rumshot/targetdir"))
+        Assert.Equal("jpg", Remembered.Item("rumshot/ssformat"))
+        Assert.Equal("jpg", Remembered.Item("rumshot/previewformat"))
+    End Sub
+
 End Class

@@ -52,7 +52,7 @@ Module Ui
                                         If Dialog.Modal AndAlso Dialog.Visible AndAlso Not Answered.Contains(Dialog) Then
                                             Answered.Add(Dialog)
                                             Seen.Add(If(TypeOf Dialog Is Carbon.MessageBox, CType(Dialog, Carbon.MessageBox).lblMessage.Text, Dialog.Text))
-                                            Reply(Dialog)
+                                            Dialog.BeginInvoke(Reply, Dialog)
                                         End If
                                     Next
                                 End Sub
@@ -86,6 +86,17 @@ Module Ui
     End Sub
 
     ''' <summary>
+    ''' Raises an input event on Target as its On method does, such as OnKeyDown for a key press.
+    ''' </summary>
+    Public Sub Raise(ByVal Target As Control, ByVal Method As String, ByVal Args As EventArgs)
+        Target.GetType().GetMethod(Method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, {Args})
+    End Sub
+
+    Public Function Named(ByVal Parent As Control, ByVal Name As String) As Control
+        Return All(Parent).First(Function(Child) Child.Name = Name)
+    End Function
+
+    ''' <summary>
     ''' Answers a save dialog by typing FileName and saving, and a message box with OK.
     ''' </summary>
     Public Function SavingAs(ByVal FileName As String) As Action(Of Form)
@@ -111,7 +122,7 @@ Module Ui
             g.FillRectangle(New SolidBrush(Right), Screen.Width \ 2, 0, Screen.Width, Screen.Height)
             Halves.Save(Picture, Imaging.ImageFormat.Png)
         End Using
-        Process.Start("display", "-window root " & Picture).WaitForExit()
+        Process.Start(New ProcessStartInfo("display", "-window root " & Picture) With {.UseShellExecute = False}).WaitForExit()
     End Sub
 
     ''' <summary>

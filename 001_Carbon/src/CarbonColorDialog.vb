@@ -635,6 +635,9 @@ Public Class CarbonColorDialog
 
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
         _Result = DialogResult.Cancel
+        ' Mono closes the form, running the Closing handler, before this Click handler runs, so
+        ' the result is set here as well.
+        DialogResult = _Result
     End Sub
 
 End Class
