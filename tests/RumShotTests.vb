@@ -48,6 +48,10 @@ Public Class RumShotTests
         Assert.Equal(New Size(300, 80), Main._PanelPreview.Size)
         Assert.Equal("wide.rstheme", New Carbon.XmlManager(ConfigFile, Carbon.XmlManager.XML_TYPE.FILE).Item("rumshot/theme"))
         Main.Close()
+
+        Main = Start()
+        Assert.Equal("Wide", Main._ListTheme.SelectedItem)
+        Main.Close()
     End Sub
 
     <Fact>

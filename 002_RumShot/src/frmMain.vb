@@ -1021,6 +1021,9 @@ Public Class frmMain
         ' the sort.
         _Themes.Insert(0, DefaultRumTheme)
         _ListTheme.Items.Insert(0, DefaultRumTheme.Name)
+        ' For Mono: its ListBox keeps the selected index, not the item, across Insert, so the
+        ' current theme is selected again by name.
+        _ListTheme.SelectedIndex = _ListTheme.Items.IndexOf(Settings.Theme.Name)
         If Settings.Theme.Name.Equals(DefaultRumTheme.Name) Then
             _ListTheme.SelectedIndex = 0
         End If
