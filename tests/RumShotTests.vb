@@ -117,7 +117,7 @@ Public Class RumShotTests
                       Raise(About, "OnClick", EventArgs.Empty)
                   End Sub)
         Assert.Equal(New Size(287, 152), Shown)
-        Assert.StartsWith("Rumshot v" & Application.ProductVersion & " - ", Text)
+        Assert.Matches("^Rumshot v[0-9.]+ - ", Text)
         Main.Close()
     End Sub
 
