@@ -137,18 +137,36 @@ Public Class CarbonTests
     End Sub
 
     <Fact>
-    Public Sub EngineErrorAndUpdateNoticeCopyTheirLinkAndItsAddress()
+    Public Sub EngineErrorAndUpdateNoticeCopyTheirLinkAndItsAddressAndTheLinkOpensIt()
+        ' An xdg-open of the test's own, first on PATH, records the address that it is given.
+        Dim Opener As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())).FullName
+        Dim Opened As String = IO.Path.Combine(Opener, "opened.txt")
+        IO.File.WriteAllText(IO.Path.Combine(Opener, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" >> " & Opened & vbLf)
+        Process.Start("chmod", "+x " & IO.Path.Combine(Opener, "xdg-open")).WaitForExit()
+        Environment.SetEnvironmentVariable("PATH", Opener & IO.Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
+
         Dim Example As New CarbonExample.ExampleForm
         Example.Show()
         Dim Copied As New List(Of String)
         For Each Shows As Button In {Example.EngineError, Example.UpdateNotice}
             Answering(Sub() Shows.PerformClick(),
                       Sub(Box)
-                          Copied.Add(CopyText(Box))
-                          Click(Box, "&OK")
+                          If TypeOf Box Is Carbon.MessageBox Then
+                              Copied.Add(CopyText(Box))
+                              Dim Link As LinkLabel = Named(Box, "Link")
+                              Raise(Link, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(Link.Links(0)))
+                              Click(Box, "&OK")
+                          Else
+                              Box.Close() ' the error message of a link that opened nothing
+                          End If
                       End Sub)
         Next
         Example.Close()
+        For Attempt As Integer = 1 To 50
+            If IO.File.Exists(Opened) AndAlso IO.File.ReadAllLines(Opened).Length = 2 Then Exit For
+            Pump(100)
+        Next
+        Assert.Equal({"http://www.product-site.example/guide/ow.asp?PythonScript", "http://www.product-site.example/beta"}, If(IO.File.Exists(Opened), IO.File.ReadAllLines(Opened), {}))
         Assert.StartsWith("Widget ScriptEngine Error" & vbCrLf & vbCrLf & "Clock could not be loaded.", Copied(0))
         Assert.EndsWith("Python FAQ - READ THIS! (http://www.product-site.example/guide/ow.asp?PythonScript)", Copied(0))
         Assert.Contains("A new BETA version", Copied(1))

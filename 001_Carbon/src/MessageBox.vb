@@ -408,6 +408,11 @@ Partial Public Class MessageBox
                 End Select
             End If
 
+            ' For Mono: Process.Start no longer hands a URL to the desktop's opener, so xdg-open gets it.
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                psi.Arguments = psi.FileName
+                psi.FileName = "xdg-open"
+            End If
             System.Diagnostics.Process.Start(psi)
         Catch ex As Win32Exception
             MsgBox("There was an error launching the Kapsules homepage.")
