@@ -34,6 +34,12 @@ Public Class CarbonTests
         Assert.Equal(Color.Red.ToArgb(), FileIcon.ToBitmap().GetPixel(8, 8).ToArgb())
         Assert.Equal(Color.Red.ToArgb(), New Icon(Saved).ToBitmap().GetPixel(8, 8).ToArgb())
         Assert.NotNull(Carbon.CarbonFileIcon.GetFolderIcon(Carbon.CarbonFileIcon.FolderIconType.Closed))
+
+        ' A missing file gets the stock icon, a document with no icons of its own its associated one.
+        Assert.NotNull(Carbon.CarbonFileIcon.GetFileIcon(IO.Path.Combine(Folder, "gone.txt"), True))
+        Assert.Equal(32, Carbon.CarbonFileIcon.GetFileIcon(IconFile, True, Carbon.CarbonFileIcon.IconSize.LargeIcon).Width)
+        IO.File.WriteAllText(IO.Path.Combine(Folder, "notes.txt"), "notes")
+        Assert.NotNull(Carbon.CarbonFileIcon.GetFileIcon(IO.Path.Combine(Folder, "notes.txt"), True))
     End Sub
 
     <Fact>
@@ -66,6 +72,10 @@ Public Class CarbonTests
         Raise(Strip, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 1, 60, 9, 0))
         Assert.Equal(CType(Strip.Image, Bitmap).GetPixel(60, 9).ToArgb(), Dialog.Color.ToArgb())
         Assert.Equal(Dialog.Color.ToArgb(), ColorTranslator.FromHtml(Html.Text).ToArgb())
+        ' The base colour is the unshaded hue under the same point, and the strip's clear edge picks nothing.
+        Assert.InRange(Named(Dialog, "pnlBaseColor").BackColor.GetHue() - Dialog.Color.GetHue(), -1.0F, 1.0F)
+        Raise(Strip, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 1, 1, 9, 0))
+        Assert.Equal(CType(Strip.Image, Bitmap).GetPixel(60, 9).ToArgb(), Dialog.Color.ToArgb())
 
         Dim Hue As Carbon.CarbonSlider = Named(Dialog, "HTrack")
         Hue.Value = 0.5

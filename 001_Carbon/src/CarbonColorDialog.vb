@@ -252,18 +252,18 @@ Public Class CarbonColorDialog
         g = Nothing
         picSystemDialog.Image = _SystemDialogImageBW
 
-        Dim ttpc As New System.Windows.Forms.ToolTip
+        Dim ttpc As New System.Windows.Forms.ToolTip(components)
         ttpc.Active = True
         ttpc.ShowAlways = True
         ttpc.SetToolTip(pnlActualColor, "Actual Color")
 
-        Dim ttpb As New System.Windows.Forms.ToolTip
+        Dim ttpb As New System.Windows.Forms.ToolTip(components)
         ttpb.Active = True
         ttpb.ShowAlways = True
         ttpb.SetToolTip(pnlBaseColor, "Base Color")
 
 
-        _ttHtml = New System.Windows.Forms.ToolTip
+        _ttHtml = New System.Windows.Forms.ToolTip(components)
         _ttHtml.Active = True
         _ttHtml.ShowAlways = True
         _ttHtml.AutomaticDelay = 0
@@ -280,6 +280,7 @@ Public Class CarbonColorDialog
         Dim RGB As New Carbon.ColorConverter.RGB(_SetColor.R, _SetColor.G, _SetColor.B)
         Dim HSVValue As Carbon.ColorConverter.HSV = Carbon.ColorConverter.RGBtoHSV(RGB)
         HSVValue.Saturation = 255
+        HSVValue.Value = 255
         ' The strip handler is reused here to position sliders, bars and panels for the start
         ' color.
         ColorBar_ColorSelected(_SetColor, Carbon.ColorConverter.HSVtoColor(HSVValue), cbColor.GetBrightColor(_SetColor))

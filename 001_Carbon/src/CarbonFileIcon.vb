@@ -105,7 +105,11 @@ Public Class CarbonFileIcon
 
         If Extract = False Then
             '//Return System Shell icon
-            flags = (flags Or IconSize)
+            If IconSize = IconSize.Shell Then
+                flags = flags Or SHGFI.SHELLICONSIZE
+            Else
+                flags = (flags Or IconSize)
+            End If
             '//Get icon from file extension
             SHGetFileInfo(Path, 256, fiIcon, fi, flags)
             thumb = fiIcon.hIcon
@@ -113,15 +117,22 @@ Public Class CarbonFileIcon
         End If
 
         Dim hWnd As System.IntPtr = New System.IntPtr(0)
-        Dim ico As Integer
+        Dim ico As IntPtr
 
         ' Fallback chain: each later step runs only while thumb is still zero. The order is shell
         ' lookup, ExtractIconEx, ExtractIcon, ExtractAssociatedIcon, and last the stock
         ' application icon.
         If thumb.ToInt32() = 0 Then
             ExtractIconEx(Path, IconSize, ico, thumb, 1)
+            ' SmallIcon takes the small icon and the other sizes the large one; the other is destroyed.
+            If IconSize = IconSize.SmallIcon Then
+                DestroyIcon(ico)
+            Else
+                DestroyIcon(thumb)
+                thumb = ico
+            End If
         End If
-        hWnd = New System.IntPtr(ico)
+        hWnd = ico
 
         ' For ExtractIcon and ExtractAssociatedIcon the size value is passed as an icon index, so
         ' Shell (2) is reduced to LargeIcon (0) first.
@@ -131,6 +142,8 @@ Public Class CarbonFileIcon
 
         If thumb.ToInt32() = 0 Then
             thumb = ExtractIcon(0, Path, IconSize)
+            ' 1 means the file holds no icons, as a document does, so the fallbacks below still run.
+            If thumb.ToInt32() = 1 Then thumb = IntPtr.Zero
         End If
 
         Dim lngRtn As Int32
@@ -140,8 +153,10 @@ Public Class CarbonFileIcon
             thumb = ExtractAssociatedIcon(0, Path, lngRtn)
         End If
 
-        If thumb.ToInt32() = 0 Then
-            thumb = LoadIcon(0, IDI_APPLICATION)
+        ' The stock application icon is shared, so it is not destroyed below.
+        Dim StockIcon As Boolean = (thumb.ToInt32() = 0)
+        If StockIcon Then
+            thumb = LoadIcon(0, New IntPtr(IDI_APPLICATION))
         End If
 
         ' The clone must be taken before DestroyIcon below, because FromHandle only wraps the
@@ -149,7 +164,9 @@ Public Class CarbonFileIcon
         Dim Icon As System.Drawing.Icon = Icon.FromHandle(thumb).Clone()
 
 
-        DestroyIcon(fiIcon.hIcon)
+        If Not StockIcon Then
+            DestroyIcon(thumb)
+        End If
 
         ' An empty SaveIconPath skips saving. Any other path is created or overwritten because of
         ' FileMode.Create.
@@ -163,14 +180,16 @@ Public Class CarbonFileIcon
 
     End Function
 
-    Private Declare Function ExtractIcon Lib "shell32.dll" Alias "ExtractIconA" (ByVal hInst As Integer, ByVal lpszExeFileName As String, ByVal nIconIndex As Integer) As Integer
+    ' The icon handles are IntPtr: for Mono, where a handle is a 64-bit pointer.
+    Private Declare Function ExtractIcon Lib "shell32.dll" Alias "ExtractIconA" (ByVal hInst As Integer, ByVal lpszExeFileName As String, ByVal nIconIndex As Integer) As IntPtr
 
-    Private Declare Function ExtractAssociatedIcon Lib "shell32.dll" Alias "ExtractAssociatedIconA" (ByVal hInst As Integer, ByVal lpIconPath As String, ByRef lpiIcon As Integer) As Integer
+    Private Declare Function ExtractAssociatedIcon Lib "shell32.dll" Alias "ExtractAssociatedIconA" (ByVal hInst As Integer, ByVal lpIconPath As String, ByRef lpiIcon As Integer) As IntPtr
 
-    Private Declare Function LoadIcon Lib "user32.dll" Alias "LoadIconA" (ByVal hInstance As Integer, ByVal lpIconName As String) As Integer
+    ' The stock icons are numeric resource ids, passed in the name's place.
+    Private Declare Function LoadIcon Lib "user32.dll" Alias "LoadIconA" (ByVal hInstance As Integer, ByVal lpIconName As IntPtr) As IntPtr
 
     Private Declare Function ExtractIconEx Lib "shell32.dll" Alias "ExtractIconExA" (ByVal lpszFile As String, ByVal nIconIndex As Integer, _
-            ByRef phiconLarge As Integer, ByRef phiconSmall As IntPtr, ByVal nIcons As Integer) As Integer
+            ByRef phiconLarge As IntPtr, ByRef phiconSmall As IntPtr, ByVal nIcons As Integer) As Integer
 
     ''' <summary>
     ''' The returned Icon wraps the HICON from GetHicon. Disposing the temporary bitmap does not

@@ -18,6 +18,9 @@ Partial Public Class CarbonSlider
             If Not components Is Nothing Then
                 components.Dispose()
             End If
+            Me._LightPen.Dispose()
+            Me._DarkPen.Dispose()
+            Me._HiLitePen.Dispose()
         End If
         MyBase.Dispose(disposing)
     End Sub

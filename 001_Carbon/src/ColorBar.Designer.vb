@@ -25,6 +25,8 @@ Partial Public Class ColorBar
             Me._Base = Nothing
             Me._Alpha.Dispose()
             Me._Alpha = Nothing
+            Me.Image.Dispose()
+            If Not Me._DropperCursor Is Nothing Then Me._DropperCursor.Dispose()
         End If
         MyBase.Dispose(disposing)
     End Sub

@@ -149,10 +149,10 @@ Public Class ColorBar
                 Try
 
                     Color = Base.GetPixel(e.X, e.Y)
-                    Bright = Me._Base.GetPixel(e.X, e.Y)
+                    Bright = Me._Base.GetPixel(e.X - 2, e.Y - 2)
                     Alpha = Me._Alpha.GetPixel(e.X, e.Y)
 
-                    If Not Color.Equals(System.Drawing.Color.Transparent) And Not Bright.Equals(System.Drawing.Color.Transparent) Then
+                    If Not Color.A = 0 And Not Bright.A = 0 Then
                         RaiseEvent ColorSelected(Color, Bright, Alpha)
                     End If
 
@@ -187,10 +187,10 @@ Public Class ColorBar
             Try
 
                 Color = Base.GetPixel(P.X, P.Y)
-                Bright = Me._Base.GetPixel(P.X, P.Y)
+                Bright = Me._Base.GetPixel(P.X - 2, P.Y - 2)
                 Alpha = Me._Alpha.GetPixel(P.X, P.Y)
 
-                If Not Color.Equals(System.Drawing.Color.Transparent) And Not Bright.Equals(System.Drawing.Color.Transparent) Then
+                If Not Color.A = 0 And Not Bright.A = 0 Then
                     RaiseEvent ColorSelected(Color, Bright, Alpha)
                 End If
 

@@ -121,6 +121,14 @@ Public Class DialogBase
 
   End Sub
 
+  Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+    If disposing AndAlso Me._PanelBrush IsNot Nothing Then
+      Me._PanelBrush.Dispose()
+      Me._PanelPen.Dispose()
+    End If
+    MyBase.Dispose(disposing)
+  End Sub
+
 #End Region
 
 #Region " Painting Methods "

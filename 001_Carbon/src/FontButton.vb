@@ -19,12 +19,16 @@ Public Class FontButton
       Return Me._DialogFont
     End Get
     Set(ByVal value As Font)
+      Dim OldFont As Font = Nothing
       If (Not Me._DialogFont Is Nothing) Then
         Me._DialogFont.Dispose()
+        ' The control's font was made by the previous set, so it goes too.
+        OldFont = Me.Font
       End If
       Me._DialogFont = value
       Dim size As Integer = Me.Font.Size
       Me.Font = New Font(value.Name, size, value.Style)
+      If (Not OldFont Is Nothing) Then OldFont.Dispose()
     End Set
   End Property
 

@@ -87,6 +87,7 @@ Partial Public Class MessageBox
         lblMessage.Height = CInt(sz.Height)
 
         Me.Text = _Title
+        Me.MinimumSize = Size.Empty
         ' Base height is the label plus 120 px for the header and buttons. For example, a 40 px
         ' label gives a 160 px form.
         Me.Height = 20 + lblMessage.Height + 100
@@ -363,7 +364,10 @@ Partial Public Class MessageBox
         bufText.Append(ControlChars.CrLf)
         bufText.Append(ControlChars.CrLf)
 
-        bufText.Append("Beta Version ")
+        If (Beta) Then
+            bufText.Append("Beta ")
+        End If
+        bufText.Append("Version ")
         bufText.Append(ver)
         bufText.Append(ControlChars.CrLf)
         bufText.Append(ControlChars.CrLf)

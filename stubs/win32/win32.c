@@ -8,6 +8,7 @@
 #include <dlfcn.h>
 #include <stdint.h>
 #include <stdlib.h>
+#include <unistd.h>
 #include <X11/Xlib.h>
 #include <X11/Xutil.h>
 
@@ -18,6 +19,7 @@ int GdipCreateBitmapFromFile(const uint16_t *filename, GpImage **bitmap);
 int GdipGetImageGraphicsContext(GpImage *image, GpGraphics **graphics);
 int GdipDeleteGraphics(GpGraphics *graphics);
 int GdipDisposeImage(GpImage *image);
+int GdipGetImageThumbnail(GpImage *image, unsigned width, unsigned height, GpImage **thumbnail, void *callback, void *data);
 
 #define PIXEL_FORMAT_32BPP_ARGB 0x26200A
 #define CAPTUREBLT 0x40000000
@@ -101,9 +103,10 @@ int DestroyIcon(void *hIcon)
     return 1;
 }
 
-int LoadIconA(int hInstance, const char *name)
+/* A stock icon, asked for by a numeric id in the name's place, is a blank icon; named ones are not here. */
+void *LoadIconA(int hInstance, const char *name)
 {
-    return 0;
+    return (uintptr_t)name >> 16 == 0 ? blank_icon() : NULL;
 }
 
 /* gdi32 */
@@ -160,8 +163,8 @@ int SHGetFileInfo(const char *path, int attributes, void **info, int size, int f
     return 1;
 }
 
-/* The file's own picture when libgdiplus can load the path, a blank icon otherwise. */
-int ExtractIconExA(const char *file, int index, int *large, void **small, int icons)
+/* The file's own picture, 32 and 16 pixels square, when libgdiplus can load the path; else no icon. */
+int ExtractIconExA(const char *file, int index, void **large, void **small, int icons)
 {
     uint16_t path[4096];
     int length = 0;
@@ -178,19 +181,23 @@ int ExtractIconExA(const char *file, int index, int *large, void **small, int ic
         }
     }
     path[length] = 0;
-    GpImage *icon = NULL;
-    if (GdipCreateBitmapFromFile(path, &icon) != 0 || icon == NULL)
-        icon = blank_icon();
-    *small = icon;
+    GpImage *picture = NULL;
+    if (GdipCreateBitmapFromFile(path, &picture) != 0 || picture == NULL)
+        return 0;
+    GdipGetImageThumbnail(picture, 32, 32, large, NULL, NULL);
+    GdipGetImageThumbnail(picture, 16, 16, small, NULL, NULL);
+    GdipDisposeImage(picture);
     return 1;
 }
 
-int ExtractIconA(int hInst, const char *file, int index)
+/* Windows answers 1 for a file that holds no icons, as a document does, and 0 for a missing one. */
+void *ExtractIconA(int hInst, const char *file, int index)
 {
-    return 0;
+    return (void *)(uintptr_t)(access(file, F_OK) == 0);
 }
 
-int ExtractAssociatedIconA(int hInst, const char *path, int *index)
+/* The icon associated with an existing file: a blank one, as SHGetFileInfo gives. */
+void *ExtractAssociatedIconA(int hInst, const char *path, int *index)
 {
-    return 0;
+    return access(path, F_OK) == 0 ? blank_icon() : NULL;
 }
