@@ -41,6 +41,7 @@ Public Class RumShotTests
     Public Sub AThemeInTheFolderIsListedAndChoosingItResizesThePreviewAndIsSaved()
         StartFresh().Close()
         WriteTheme("wide.rstheme", "Wide", 300, 80)
+        File.WriteAllText(Path.Combine(ThemeFolder, "broken.rstheme"), "not a zip")
         Dim Main As RumShot.frmMain = Start()
         Assert.Equal({"Default", "Wide"}, Main._ListTheme.Items.Cast(Of String))
 
@@ -51,6 +52,12 @@ Public Class RumShotTests
 
         Main = Start()
         Assert.Equal("Wide", Main._ListTheme.SelectedItem)
+        Main.Close()
+
+        ' A chosen package that can no longer be read gives the built-in theme.
+        File.WriteAllText(Path.Combine(ThemeFolder, "wide.rstheme"), "not a zip")
+        Main = Start()
+        Assert.Equal("Default", Main._ListTheme.SelectedItem)
         Main.Close()
     End Sub
 

@@ -33,6 +33,8 @@ Public Class ThemeToolbox
     ''' <returns>RumshotTheme object</returns>
     Public Shared Function LoadTheme(ByVal File As FileInfo) As RumshotTheme
         Dim dir As String = ExtractTheme(File.FullName)
+        ' A package that could not be extracted gives no folder and no theme.
+        If dir = String.Empty Then Return Nothing
 
         Try
             Dim xml As New Carbon.XmlManager(dir & "\rstheme.xml", Carbon.XmlManager.XML_TYPE.XML_EXTERNAL)
@@ -61,9 +63,9 @@ Public Class ThemeToolbox
                 Dim PathToShotMask As String = dir & "\" & xml.Item("rstheme/shot/mask", "", False)
 
                 If (System.IO.File.Exists(PathToShotMask) = True) Then
-                    Dim str As New FileStream(PathToShotMask, IO.FileMode.Open, IO.FileAccess.Read)
+                    ' The image reads its stream as long as it lives, so it gets a copy in memory that stays open.
+                    Dim str As New MemoryStream(System.IO.File.ReadAllBytes(PathToShotMask))
                     newRSTTheme.ShotMask = Image.FromStream(str)
-                    str.Close()
                     str = Nothing
                 End If
                 newRSTTheme.PreviewWidth = xml.Item("rstheme/preview/width", "", False)
@@ -88,9 +90,8 @@ Public Class ThemeToolbox
                             ImagePath = (dir & "\") & ImagePath
 
                             If (System.IO.File.Exists(ImagePath) = True) Then
-                                Dim str As New FileStream(ImagePath, IO.FileMode.Open, IO.FileAccess.Read)
+                                Dim str As New MemoryStream(System.IO.File.ReadAllBytes(ImagePath))
                                 layerimage.LayerImage = Image.FromStream(str)
-                                str.Close()
                                 str = Nothing
                                 layerimage.Width = CInt((_Node.SelectSingleNode("width").InnerXml))
                                 layerimage.Height = CInt(_Node.SelectSingleNode("height").InnerXml)
@@ -209,7 +210,10 @@ Public Class ThemeToolbox
             f = c.GetManifestResourceStream([nameSpace] & "." & FileName)
 
             If Not f Is Nothing Then
-                Return New Bitmap(f)
+                ' The bitmap reads its stream as long as it lives, so it gets a copy that outlives f.
+                Dim Copy As New MemoryStream
+                f.CopyTo(Copy)
+                Return New Bitmap(Copy)
             End If
         Catch ex As Exception
 

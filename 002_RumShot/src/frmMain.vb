@@ -77,8 +77,8 @@ Public Class frmMain
         _CheckRealtime.Checked = Settings.App.UpdateRealtime
         _CheckSaveDiff.Checked = Settings.App.SaveSsDiff
         ' Quality is stored as 0 to 100 and shown in tenths. CInt rounds half to even, so 85 shows
-        ' as "8". Setting the text runs _TextJPGQuality_TextChanged, which picks the combo band,
-        ' and that band's handler may then replace the quality with its preset.
+        ' as "8". Setting the text runs _TextJPGQuality_TextChanged, which picks the combo band;
+        ' while loading, that band's handler keeps the quality.
         _TextJPGQuality.Text = CInt(Settings.App.JpgQuality / 10)
 
         ' A stored quality above 100 matches no band and leaves the combo unselected.
@@ -305,7 +305,7 @@ Public Class frmMain
         ' The extension without its dot becomes the remembered format, and the next dialog lists
         ' that format first. The default "Png" from VerifySettings reaches Case Else, which also
         ' picks PNG.
-        Settings.App.SsImageFormat = SaveFile.Extension.Replace(".", String.Empty)
+        Settings.App.SsImageFormat = SaveFile.Extension.Replace(".", String.Empty).ToLower
 
         Dim ImgFormat As ImageFormat
 
@@ -349,7 +349,7 @@ Public Class frmMain
         '***special drawing instructions of a previous layer.
 
         Settings.App.TargetDir = SaveFile.DirectoryName
-        Settings.App.PreviewImageFormat = SaveFile.Extension.Replace(".", String.Empty)
+        Settings.App.PreviewImageFormat = SaveFile.Extension.Replace(".", String.Empty).ToLower
 
         Dim ImgFormat As ImageFormat
 
@@ -480,6 +480,7 @@ Public Class frmMain
 
         If _MoveTimer Is Nothing Then
             _MoveTimer = New System.Timers.Timer(500)
+            _MoveTimer.SynchronizingObject = Me
             AddHandler _MoveTimer.Elapsed, AddressOf MoveTimerElapsed
         End If
 
@@ -493,9 +494,8 @@ Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' The timer has no SynchronizingObject, so Elapsed runs on a thread-pool thread. Reading
-    ''' Location and regenerating the preview here depends on CheckForIllegalCrossThreadCalls being
-    ''' turned off in the constructor.
+    ''' The timer's SynchronizingObject is this form, so Elapsed runs on the form's thread and
+    ''' never rebuilds the preview while the panel paints it.
     ''' </summary>
     Private Sub MoveTimerElapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs)
         ' This is a debounce. The preview is only rebuilt once two ticks 500 ms apart see the same
@@ -543,6 +543,7 @@ Public Class frmMain
             If Settings.App.ShowSolidBackground Then
                 Dim BgBrush As New SolidBrush(ColorTranslator.FromHtml(Settings.App.BgColor))
                 pg.FillRectangle(BgBrush, New Rectangle(0, 0, _PanelPreview.Width, _PanelPreview.Height))
+                BgBrush.Dispose()
             Else
                 pg.DrawImage(_TransBack, 0, 0)
             End If
@@ -572,6 +573,7 @@ Public Class frmMain
                 End If
             Next
         Next
+        pg.Dispose()
 
         _ButtonTake.Top = _PanelPreview.Height + _PanelPreview.Top + 6
         _ButtonSave.Top = _ButtonTake.Top
@@ -745,7 +747,7 @@ Public Class frmMain
         Dim StartTime As TimeSpan = Now.TimeOfDay
 
         '**Use pointers for faster image manipulation
-        Dim PreviewPreData As BitmapData = Preview.LockBits(New Rectangle(0, 0, Preview.Width, Preview.Height), ImageLockMode.ReadOnly, Preview.PixelFormat)
+        Dim PreviewPreData As BitmapData = Preview.LockBits(New Rectangle(0, 0, Preview.Width, Preview.Height), ImageLockMode.ReadWrite, Preview.PixelFormat)
         Dim PreviewMaskData As BitmapData = Settings.Theme.ShotMask.LockBits(New Rectangle(0, 0, Settings.Theme.ShotMask.Width, Settings.Theme.ShotMask.Height), ImageLockMode.ReadOnly, Settings.Theme.ShotMask.PixelFormat)
         Dim Bytes As Integer = Preview.Width * Preview.Height * 4
         ' A VB array declared with (Bytes) holds Bytes + 1 elements.
@@ -785,7 +787,7 @@ Public Class frmMain
         For HeightHeap = 0 To PreviewPreData.Height - 1
             For ScanHeap = 0 To PreviewPreData.Width - 1
                 PixelHeap = (Stride * HeightHeap) + (4 * ScanHeap)
-                Dim AlphaHeap As Byte = Marshal.ReadByte(PreviewMaskData.Scan0, PixelHeap + 3)
+                Dim AlphaHeap As Byte = PreviewMaskPixel(PixelHeap + 3)
                 If AlphaHeap < 255 Then
                     PreviewPrePixel(PixelHeap + 3) = AlphaHeap
                 End If
@@ -929,13 +931,13 @@ Public Class frmMain
         End If
 
         Dim TitleSize As SizeF = e.Graphics.MeasureString(CurrentTheme.Name, _ListTheme.Font)
-        Dim ThemeSize As New Size(Settings.Theme.PreviewWidth, Settings.Theme.PreviewHeight)
+        Dim ThemeSize As New Size(CurrentTheme.PreviewWidth, CurrentTheme.PreviewHeight)
         Dim ThemeScale As Single
         ' The item is 2 pixels narrower than the list, and the thumbnail width limit is derived
         ' from this value.
         e.ItemWidth = _ListTheme.Width - 2
 
-        If CurrentTheme.PreviewWidth < CurrentTheme.PreviewHeight Then
+        If CurrentTheme.PreviewWidth > CurrentTheme.PreviewHeight Then
             If ThemeSize.Width > e.ItemWidth - 8 Then
                 ThemeScale = (e.ItemWidth - 8) / ThemeSize.Width
                 ThemeSize.Width = e.ItemWidth - 8
@@ -1012,7 +1014,7 @@ Public Class frmMain
                 _ListTheme.SelectedIndex = _ListTheme.Items.Count - 1
             End If
 
-            ThemePgs.ProgressPercent = (Theme / ProgressSteps) * 100 * 2
+            ThemePgs.ProgressPercent = 50 + (Theme / ProgressSteps) * 100 / 2
 
             Application.DoEvents()
         Next
@@ -1064,6 +1066,7 @@ Public Class frmMain
             ErrorMessage.Icon = Me.Icon
             ErrorMessage.ShowDialog()
             Application.Exit()
+            End
         End If
 
     End Sub
@@ -1181,7 +1184,8 @@ Public Class frmMain
             If Not ThemeFile.Exists Then
                 Settings.Theme = LoadDefaultTheme()
             Else
-                Settings.Theme = LoadTheme(ThemeFile)
+                ' A package that can no longer be read gives the built-in theme too.
+                Settings.Theme = If(LoadTheme(ThemeFile), LoadDefaultTheme())
             End If
         End If
 
@@ -1403,6 +1407,11 @@ Public Class frmMain
     End Sub
 
     Private Sub _ComboJPGQuality_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles _ComboJPGQuality.SelectedIndexChanged
+
+        ' While loading, the combo only shows the stored quality's band and keeps the quality.
+        If _Loading Then
+            Exit Sub
+        End If
 
         Settings.App.JpgQuality = CInt(_TextJPGQuality.Text) * 10
         _TextChanging = True

@@ -8,6 +8,9 @@ Partial Class frmPop
         If disposing AndAlso components IsNot Nothing Then
             components.Dispose()
         End If
+        If disposing AndAlso _MoveTimer IsNot Nothing Then
+            _MoveTimer.Dispose()
+        End If
         MyBase.Dispose(disposing)
     End Sub
 

@@ -411,6 +411,8 @@ Public Class frmPop
         ' _LastPos is only reset when polling begins.
         If _MoveTimer Is Nothing Then
             _MoveTimer = New Timers.Timer(500)
+            ' Elapsed then runs on the form's thread, which owns the window and _LastPos.
+            _MoveTimer.SynchronizingObject = Me
             AddHandler _MoveTimer.Elapsed, AddressOf MoveTimerElapsed
         End If
         If _MoveTimer.Enabled = False Then
