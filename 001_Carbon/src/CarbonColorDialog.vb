@@ -193,7 +193,7 @@ Public Class CarbonColorDialog
     Private _ttHtml As System.Windows.Forms.ToolTip
 
     Private _Result As System.Windows.Forms.DialogResult
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub CarbonColorDialog_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         _Result = DialogResult.OK
 
         ' The strip on the form is cbColor. InitializeComponent never creates the ColorBar
@@ -436,7 +436,7 @@ Public Class CarbonColorDialog
             If hTheme.Equals(IntPtr.Zero) = False Then
 
                 ' The device context must be released before g is used again, because
-                ' Form1_Load draws the icon on the same Graphics right after this call.
+                ' CarbonColorDialog_Load draws the icon on the same Graphics right after this call.
                 Dim hDC As IntPtr = g.GetHdc()
                 Dim r, c As RECT
                 r = New RECT

@@ -44,14 +44,14 @@ Public Class ColorBar
         Dim R As System.Drawing.Rectangle = New System.Drawing.Rectangle(2, 2, _Base.Width, _Base.Height)
         Dim cb As New System.Drawing.Drawing2D.ColorBlend
         ' An angle of 90 degrees runs the gradient top to bottom.
-        Dim g8bppLlin As New System.Drawing.Drawing2D.LinearGradientBrush(R, _
+        Dim ShadeBrush As New System.Drawing.Drawing2D.LinearGradientBrush(R, _
                                   System.Drawing.Color.White, _
                                   System.Drawing.Color.Black, _
                                   90.0F, False)
 
         cb.Colors = Colors
         cb.Positions = Position
-        g8bppLlin.InterpolationColors = cb
+        ShadeBrush.InterpolationColors = cb
 
         ' Same size as _Base but drawn at offset 2,2. Columns and rows 0-1 stay transparent, and
         ' the last two of the hue fall outside the bitmap.
@@ -61,7 +61,7 @@ Public Class ColorBar
         g = System.Drawing.Graphics.FromImage(bmpOut)
         g.DrawImage(Me._Base, 2, 2, _Base.Width, _Base.Height)
         R = New Rectangle(2, 2, Me._Base.Width, Me._Base.Height)
-        g.FillRectangle(g8bppLlin, R)
+        g.FillRectangle(ShadeBrush, R)
         g.Dispose()
         g = Nothing
         Me.Image = bmpOut
@@ -73,11 +73,11 @@ Public Class ColorBar
         Me._Alpha = New Bitmap(_Base.Width, _Base.Height, Imaging.PixelFormat.Format32bppArgb)
         g = Graphics.FromImage(Me._Alpha)
         g.FillRectangle(Whites, R)
-        g.FillRectangle(g8bppLlin, R)
+        g.FillRectangle(ShadeBrush, R)
         Whites.Dispose()
         Whites = Nothing
-        g8bppLlin.Dispose()
-        g8bppLlin = Nothing
+        ShadeBrush.Dispose()
+        ShadeBrush = Nothing
         g.Dispose()
         g = Nothing
 
@@ -130,7 +130,7 @@ Public Class ColorBar
         Return objBitmap
     End Function
 
-    Private Sub SliderArrow_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
+    Private Sub ColorBar_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         ' Hit box is x 1..202, y 1..19. Outside it the default cursor is restored.
         If e.X > 0 And e.X < 203 And e.Y > 0 And e.Y < 20 Then
             Dim Base As System.Drawing.Bitmap

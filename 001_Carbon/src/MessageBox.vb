@@ -147,7 +147,7 @@ Partial Public Class MessageBox
     ''' KeyPreview is set in the designer, so these keys reach the form even when a button has
     ''' focus.
     ''' </summary>
-    Private Sub frmMsg_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub MessageBox_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         If e.KeyData = (Keys.F4 Or Keys.Alt) Then
             e.Handled = True
         ElseIf (e.KeyData = (Keys.C Or Keys.Control)) Then
@@ -209,7 +209,7 @@ Partial Public Class MessageBox
             Call Me.Close()
         End If
     End Sub
-    Private Sub frmMsg_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseUp
+    Private Sub MessageBox_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseUp
         Me.Focus()
     End Sub
 

@@ -695,7 +695,7 @@ Public Class frmMain
         Dim PreviewMaskData As BitmapData = MaskImage.LockBits(New Rectangle(0, 0, Settings.Theme.ShotMask.Width, Settings.Theme.ShotMask.Height), ImageLockMode.ReadOnly, Settings.Theme.ShotMask.PixelFormat)
 
         Dim Bytes As Integer = Preview.Width * Preview.Height * 4
-        Dim BitsPerPixel As Integer = 4
+        Dim BytesPerPixel As Integer = 4
 
         Dim AlphaHeap As Byte
         Dim PixelHeap As Integer
@@ -711,7 +711,7 @@ Public Class frmMain
                 ' +3. With a 472-pixel-wide preview the stride is 1888, so pixel 5 of row 2 starts
                 ' at 3776 + 20 = 3796 and its alpha is at 3799. The mask is read at the same
                 ' offset, so it must share the preview's width, height and 32bpp layout.
-                PixelHeap = (Stride * HeightHeap) + (4 * ScanHeap)
+                PixelHeap = (Stride * HeightHeap) + (BytesPerPixel * ScanHeap)
                 AlphaHeap = Marshal.ReadByte(PreviewMaskData.Scan0, PixelHeap + 3)
                 ' Only mask pixels below full opacity replace the preview's alpha. A fully opaque
                 ' mask pixel (255) leaves the preview's own alpha as it was.
@@ -783,10 +783,10 @@ Public Class frmMain
 
         '*********************************************************
         ''***MAIN ROUTINE
-        Dim Inc As Integer = 4
+        Dim BytesPerPixel As Integer = 4
         For HeightHeap = 0 To PreviewPreData.Height - 1
             For ScanHeap = 0 To PreviewPreData.Width - 1
-                PixelHeap = (Stride * HeightHeap) + (4 * ScanHeap)
+                PixelHeap = (Stride * HeightHeap) + (BytesPerPixel * ScanHeap)
                 Dim AlphaHeap As Byte = PreviewMaskPixel(PixelHeap + 3)
                 If AlphaHeap < 255 Then
                     PreviewPrePixel(PixelHeap + 3) = AlphaHeap
@@ -1581,8 +1581,8 @@ Public Class frmMain
 
         ' 5000 is only the starting capacity, and the stream grows as the serialized theme needs.
         Dim InitCopyStream As New MemoryStream(5000)
-        Dim CopyStreamConext As New Runtime.Serialization.StreamingContext(Runtime.Serialization.StreamingContextStates.Clone)
-        Dim CopyFormatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter(Nothing, CopyStreamConext)
+        Dim CopyStreamContext As New Runtime.Serialization.StreamingContext(Runtime.Serialization.StreamingContextStates.Clone)
+        Dim CopyFormatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter(Nothing, CopyStreamContext)
         CopyFormatter.Serialize(InitCopyStream, obj)
         ' The stream is rewound so Deserialize reads from the first serialized byte.
         InitCopyStream.Seek(0, SeekOrigin.Begin)

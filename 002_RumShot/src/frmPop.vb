@@ -78,12 +78,8 @@ Public Class frmPop
 
     'Declarations req. by API
     Private Structure ST_SIZE
-        ''' <summary>
-        ''' Field order follows the Win32 SIZE structure, width first, so vSize carries the width
-        ''' and hSize the height whatever the names suggest.
-        ''' </summary>
-        Dim vSize As Integer
-        Dim hSize As Integer
+        Dim cx As Integer
+        Dim cy As Integer
     End Structure
 
     Private Structure RECT
@@ -205,7 +201,7 @@ Public Class frmPop
         _Loading = False
     End Sub
 
-    Private Sub frmAbout_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
+    Private Sub frmPop_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         ' The wait-cursor check stops dragging while a mask is being applied.
         If e.Button = Windows.Forms.MouseButtons.Left And Me.Cursor <> Windows.Forms.Cursors.WaitCursor Then
             ' Capture is released and a caption hit is sent (2 is HTCAPTION) so Windows runs its
@@ -321,7 +317,7 @@ Public Class frmPop
         ProgressForm.Show()
 
         'Declarations
-        Dim szImage, stride, szResult As Integer
+        Dim szImage, BytesPerPixel, szResult As Integer
         Dim SliceRef, MaskRef As System.Drawing.Imaging.BitmapData
         Dim resultValues, maskValues As Byte()
         Dim I, X As Integer
@@ -345,8 +341,7 @@ Public Class frmPop
         ' The mask is unlocked as soon as it is copied, since only the copy is read below.
         Settings.Theme.ShotMask.UnlockBits(MaskRef)
 
-        ' Bytes per pixel. VB names ignore case, so Stride below is this same variable.
-        stride = 4
+        BytesPerPixel = 4
 
         'Loop through each row in the result array
         For I = 0 To SliceRef.Height - 1
@@ -355,20 +350,20 @@ Public Class frmPop
             For X = 0 To SliceRef.Width - 1
 
                 'Get the start position in bytes
-                szResult = (SliceRef.Stride * I) + (4 * X)
+                szResult = (SliceRef.Stride * I) + (BytesPerPixel * X)
 
                 'Get the alpha byte
                 AlphaByte = maskValues(szResult + 3)
 
                 'Change if different
                 If AlphaByte < Byte.MaxValue Then
-                    ' Stride * 3 \ 4 is 4 * 3 \ 4 = 3, the alpha byte of the pixel.
-                    resultValues((szResult) + Stride * 3 \ 4) = AlphaByte
+                    ' BytesPerPixel * 3 \ 4 is 3, the alpha byte of the pixel.
+                    resultValues((szResult) + BytesPerPixel * 3 \ 4) = AlphaByte
                 End If
 
                 ' Percent done by byte offset: for 100x100, the last alpha byte is offset 39999 of
                 ' a 40001-element array, about 99.99.
-                ProgressForm.ProgressPercent = ((((szResult) + Stride * 3 \ 4) / (resultValues.Length)) * 100)
+                ProgressForm.ProgressPercent = ((((szResult) + BytesPerPixel * 3 \ 4) / (resultValues.Length)) * 100)
 
                 ' Keeps the progress form painting while the disabled form ignores input.
                 Application.DoEvents()
@@ -482,9 +477,8 @@ Public Class frmPop
 
         'set the window size to that of the foreground picture
         With imageSize
-            .hSize = Me.Height
-            ' Width goes into the first field, matching SIZE.cx.
-            .vSize = Me.Width
+            .cy = Me.Height
+            .cx = Me.Width
         End With
 
         '// create a temp bitmap to make all our changes on
