@@ -110,12 +110,11 @@ Public Class CarbonColorDialog
         Dim Color As System.Drawing.Color
         Dim HSVValue As ColorConverter.HSV
 
-        Dim Wert As Single = Value
         Color = pnlActualColor.BackColor
 
         Dim RGB As New Carbon.ColorConverter.RGB(Color.R, Color.G, Color.B)
         HSVValue = Carbon.ColorConverter.RGBtoHSV(RGB)
-        HSVValue.Saturation = Wert * 255
+        HSVValue.Saturation = Value * 255
 
         ChangeActualColor(Carbon.ColorConverter.HSVtoColor(HSVValue))
     End Sub
@@ -126,12 +125,11 @@ Public Class CarbonColorDialog
         Dim Color As System.Drawing.Color
         Dim HSVValue As ColorConverter.HSV
 
-        Dim Wert As Single = Value
         Color = pnlActualColor.BackColor
 
         Dim RGB As New Carbon.ColorConverter.RGB(Color.R, Color.G, Color.B)
         HSVValue = Carbon.ColorConverter.RGBtoHSV(RGB)
-        HSVValue.Value = Wert * 255
+        HSVValue.Value = Value * 255
 
         ChangeActualColor(Carbon.ColorConverter.HSVtoColor(HSVValue))
     End Sub
@@ -299,10 +297,8 @@ Public Class CarbonColorDialog
             Dim CallingAssembly As Reflection.Assembly = System.Reflection.Assembly.GetCallingAssembly()
             Dim ResourceImageStream As System.IO.Stream
             Dim ResourceImage As System.Drawing.Bitmap
-            Dim ProjectName As String = "Carbon"
 
-            ProjectName = ProjectName.Replace(" ", "_")
-            ResourceImageStream = CallingAssembly.GetManifestResourceStream(ProjectName & "." & FileName)
+            ResourceImageStream = CallingAssembly.GetManifestResourceStream("Carbon." & FileName)
             If Not (ResourceImageStream Is Nothing) Then
                 ResourceImage = New System.Drawing.Bitmap(ResourceImageStream)
                 Return ResourceImage
@@ -493,7 +489,6 @@ Public Class CarbonColorDialog
     ''' </summary>
     Friend Function ShowShadow() As Boolean
         Dim OS As OperatingSystem = System.Environment.OSVersion
-        Dim Version As String
 
         With OS
             Select Case .Platform
@@ -501,7 +496,6 @@ Public Class CarbonColorDialog
                     Select Case .Version.Major
                         Case 5
                             If .Version.Major = 5 And .Version.Minor = 0 Then
-                                Version = "Windows 2000"
                                 Return False
                             End If
                     End Select
@@ -527,9 +521,6 @@ Public Class CarbonColorDialog
 
     Private Sub ColorChanged(ByVal c As System.Drawing.Color)
         Try
-            Dim Color As System.Drawing.Color
-            Color = c
-
             Dim RGB As New Carbon.ColorConverter.RGB(c.R, c.G, c.B)
             Dim HSVValue As Carbon.ColorConverter.HSV = Carbon.ColorConverter.RGBtoHSV(RGB)
 
@@ -549,7 +540,7 @@ Public Class CarbonColorDialog
             ' This must stay last. The slider assignments above run with _ChangeH, _ChangeS
             ' and _ChangeL set, so each ValueChanged handler rebuilds the panel from the old
             ' color mixed with one new component; this line puts back the exact color c.
-            ChangeActualColor(Color)
+            ChangeActualColor(c)
         Catch ex As Exception
         End Try
     End Sub

@@ -116,7 +116,6 @@ Public Class CarbonFileIcon
 
         End If
 
-        Dim hWnd As System.IntPtr = New System.IntPtr(0)
         Dim ico As IntPtr
 
         ' Fallback chain: each later step runs only while thumb is still zero. The order is shell
@@ -132,7 +131,6 @@ Public Class CarbonFileIcon
                 thumb = ico
             End If
         End If
-        hWnd = ico
 
         ' For ExtractIcon and ExtractAssociatedIcon the size value is passed as an icon index, so
         ' Shell (2) is reduced to LargeIcon (0) first.

@@ -11,7 +11,6 @@ Module CarbonGlobal
     ''' version, including Windows 9x, returns True.
     ''' </summary>
     Public Function WindowsXp() As Boolean
-        Dim lTargetOS As String
         Dim xp As OperatingSystem
 
         xp = System.Environment.OSVersion
@@ -24,7 +23,6 @@ Module CarbonGlobal
                         Case 5
                             Select Case .Version.Minor
                                 Case 0
-                                    lTargetOS = "Windows 2000"
                                     Return (False)
                             End Select
                     End Select

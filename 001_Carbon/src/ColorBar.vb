@@ -223,9 +223,7 @@ Public Class ColorBar
         Try
             ' The resource name is "Carbon." followed by FileName. Any failure returns Nothing.
             Dim Asm As Reflection.Assembly = Reflection.Assembly.GetCallingAssembly()
-            Dim AsmName As String = "Carbon"
-            AsmName = AsmName.Replace(" ", "_")
-            Dim MyStream As IO.Stream = Asm.GetManifestResourceStream(AsmName & "." & FileName)
+            Dim MyStream As IO.Stream = Asm.GetManifestResourceStream("Carbon." & FileName)
             Return MyStream
         Catch ex As Exception
         End Try

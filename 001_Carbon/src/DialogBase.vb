@@ -64,10 +64,7 @@ Public Class DialogBase
 
   Protected Overrides ReadOnly Property CreateParams() As System.Windows.Forms.CreateParams
     Get
-      Dim p As CreateParams = New CreateParams
-      ' The new instance is replaced at once; only the base parameters plus the shadow bit are
-      ' returned.
-      p = MyBase.CreateParams
+      Dim p As CreateParams = MyBase.CreateParams
       If _ShowShadow Then
         p.ClassStyle = p.ClassStyle Or CS_DROPSHADOW
       End If

@@ -61,7 +61,7 @@ Public Class ScreenShot
         deskhwnd = GetDesktopWindow()
         desktopDC = GetWindowDC(deskhwnd)
 
-        Dim succeeded As Boolean = BitBlt(hDC, 0, 0, _RectScreen.Width, _RectScreen.Height, desktopDC, _RectScreen.X, _RectScreen.Y, CInt(SRCCOPY Or CAPTUREBLT))
+        Dim succeeded As Boolean = BitBlt(hDC, 0, 0, _RectScreen.Width, _RectScreen.Height, desktopDC, _RectScreen.X, _RectScreen.Y, SRCCOPY Or CAPTUREBLT)
 
         ReleaseDC(deskhwnd, desktopDC)
         dibGraph.ReleaseHdc(hDC)

@@ -204,10 +204,8 @@ Public Class ThemeToolbox
 
         Try
             Dim c As Assembly = Assembly.GetCallingAssembly()
-            Dim [nameSpace] As String = "RumShot"
-            [nameSpace] = [nameSpace].Replace(" ", "_")
 
-            f = c.GetManifestResourceStream([nameSpace] & "." & FileName)
+            f = c.GetManifestResourceStream("RumShot." & FileName)
 
             If Not f Is Nothing Then
                 ' The bitmap reads its stream as long as it lives, so it gets a copy that outlives f.
@@ -236,10 +234,8 @@ Public Class ThemeToolbox
 
         Try
             Dim c As Assembly = Assembly.GetCallingAssembly()
-            Dim [nameSpace] As String = "RumShot"
-            [nameSpace] = [nameSpace].Replace(" ", "_")
 
-            f = c.GetManifestResourceStream([nameSpace] & "." & FileName)
+            f = c.GetManifestResourceStream("RumShot." & FileName)
 
             If Not f Is Nothing Then
                 Dim x As New StreamReader(f)
