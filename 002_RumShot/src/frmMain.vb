@@ -1342,8 +1342,8 @@ Public Class frmMain
     End Sub
 
     Private Sub _TextJPGQuality_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles _TextJPGQuality.KeyPress
-        ' Character 8 is backspace, which is always allowed so the box can be cleared.
-        If Asc(e.KeyChar) = 8 Then
+        ' Backspace is always allowed so the box can be cleared.
+        If e.KeyChar = ControlChars.Back Then
             Exit Sub
         ElseIf Char.IsNumber(e.KeyChar) = False Then
             e.Handled = True

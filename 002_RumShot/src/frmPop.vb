@@ -204,10 +204,9 @@ Public Class frmPop
     Private Sub frmPop_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         ' The wait-cursor check stops dragging while a mask is being applied.
         If e.Button = Windows.Forms.MouseButtons.Left And Me.Cursor <> Windows.Forms.Cursors.WaitCursor Then
-            ' Capture is released and a caption hit is sent (2 is HTCAPTION) so Windows runs its
-            ' own window drag.
+            ' Capture is released and a caption hit is sent so Windows runs its own window drag.
             ReleaseCapture()
-            SendMessage(Me.Handle, WM_NCLBUTTONDOWN, 2, 0)
+            SendMessage(Me.Handle, WM_NCLBUTTONDOWN, HTCAPTION, 0)
         End If
     End Sub
 
@@ -492,19 +491,16 @@ Public Class frmPop
 
         ' A window drawn through UpdateLayeredWindow does not paint its child controls, so the
         ' button's image is copied into the bitmap by hand.
-        Dim X As Bitmap = Nothing
-        X = CreateScreenshot(_ButtonPop)
-        g.DrawImage(X, _ButtonPop.Left, _ButtonPop.Top, _ButtonPop.Width, _ButtonPop.Height)
+        Dim ButtonImage As Bitmap = CreateScreenshot(_ButtonPop)
+        g.DrawImage(ButtonImage, _ButtonPop.Left, _ButtonPop.Top, _ButtonPop.Width, _ButtonPop.Height)
         g.Dispose()
-        X.Dispose()
-        X = Nothing
+        ButtonImage.Dispose()
+        ButtonImage = Nothing
 
         'retrieve bitmap handle
-        hBitmap = Nothing
         hBitmap = bmpTemp.GetHbitmap(Drawing.Color.FromArgb(0))
 
         'select the bitmap into the screen display context
-        hOldBitmap = Nothing
         ' The bitmap must be selected into the DC for UpdateLayeredWindow to read it, and is
         ' selected out again before being deleted.
         hOldBitmap = SelectObject(screenDC, hBitmap)
