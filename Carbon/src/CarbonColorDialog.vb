@@ -590,7 +590,7 @@ Public Class CarbonColorDialog
     ''' digits.
     ''' </summary>
     Public Function ToHex(ByVal Num As Integer) As String
-        Dim sTemp As String = CStr(Hex(Num))
+        Dim sTemp As String = Hex(Num)
         If Len(sTemp) Mod 2 = 1 Then
             sTemp = "0" & sTemp
         End If
